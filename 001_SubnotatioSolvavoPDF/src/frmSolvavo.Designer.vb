@@ -168,8 +168,7 @@ Partial Class frmSolvavo
         '
         'PDFOrigenBindingSource
         '
-        Me.PDFOrigenBindingSource.DataSource = GetType(SubnotatioPDF.PDFOrigen)
-        Me.PDFOrigenBindingSource.Sort = "Orden"
+        Me.PDFOrigenBindingSource.DataSource = GetType(PDFOrigen)
         '
         'WinExplorerView2
         '
@@ -565,7 +564,7 @@ Partial Class frmSolvavo
         'ListaPagPdfBindingSource
         '
         Me.ListaPagPdfBindingSource.AllowNew = False
-        Me.ListaPagPdfBindingSource.DataSource = GetType(SubnotatioPDF.ListaPagPdf)
+        Me.ListaPagPdfBindingSource.DataSource = GetType(ListaPagPdf)
         '
         'WinExplorerView1
         '
