@@ -185,7 +185,7 @@ namespace SubnotatioPDF
                 msIn.Close();
                 msIn.Dispose();
 
-                Image fImage = Image.FromFile("Images\\FirmarAqui2.png");
+                Image fImage = Image.FromFile(Path.Combine("Images", "FirmarAqui2.png"));
 
                 msOut = new MemoryStream();
                 fImage.Save(msOut, System.Drawing.Imaging.ImageFormat.Png);
@@ -223,7 +223,7 @@ namespace SubnotatioPDF
             {
                 pdfPage.Canvas.Clear();
 
-                Image fImage = Image.FromFile("Images\\FirmarAqui2.png");
+                Image fImage = Image.FromFile(Path.Combine("Images", "FirmarAqui2.png"));
                 msImg = new MemoryStream();
                 fImage.Save(msImg, System.Drawing.Imaging.ImageFormat.Png);
 
