@@ -19,11 +19,12 @@ public class SubnotatioDBEntitiesContext : DbContext
     public DbSet<Documento> Documento { get; set; }
     public DbSet<Pagina> Pagina { get; set; }
     public DbSet<Configuracion> Configuracion { get; set; }
+    public DbSet<Log> Log { get; set; }
 
     /// <summary>Stores one log row, dated now, and saves the context.</summary>
     public static void GrabaLog(SubnotatioDBEntitiesContext ctx, int documentoId, string texto, string nombre, string enCalidadDe, string resultado)
     {
-        ctx.Set<Log>().Add(new Log
+        ctx.Log.Add(new Log
         {
             DocumentoId = documentoId,
             Fecha = DateTime.Now,
