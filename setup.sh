@@ -1,0 +1,54 @@
+#!/usr/bin/env bash
+# Installs what the programs, the example and the tests need (Debian packages), builds everything
+# and starts the services on this machine, each once: Xvfb with a window manager on :99, MariaDB
+# (database user subnotatio), the SQL Server stand-in on 127.0.0.1:14330 and aiosmtpd on
+# 127.0.0.1:2525 (messages kept in .run/mail). Run as root from the repository's root.
+set -euo pipefail
+cd "$(dirname "$0")"
+mkdir -p .run
+
+packages="mono-complete xvfb xauth openbox poppler-utils openssl mariadb-server python3-aiosmtpd"
+if ! dpkg -s $packages >/dev/null 2>&1; then
+    apt-get update
+    DEBIAN_FRONTEND=noninteractive apt-get install -y $packages
+fi
+
+dotnet build Subnotatio.slnx -nologo -v q
+
+listening() { (echo > "/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
+
+if [ ! -e /tmp/.X11-unix/X99 ]; then
+    Xvfb :99 -screen 0 1280x1024x24 > .run/xvfb.log 2>&1 &
+    sleep 1
+    DISPLAY=:99 openbox > .run/openbox.log 2>&1 &
+fi
+
+if ! mariadb-admin ping --silent 2>/dev/null; then
+    mkdir -p /run/mysqld && chown mysql:mysql /run/mysqld
+    mysqld_safe --user=mysql --bind-address=127.0.0.1 --port=3306 > .run/mariadb.log 2>&1 &
+    for _ in $(seq 60); do mariadb-admin ping --silent 2>/dev/null && break; sleep 1; done
+fi
+mariadb -e "CREATE USER IF NOT EXISTS 'subnotatio'@'%' IDENTIFIED BY 'subnotatio';
+            GRANT ALL ON subnotatio.* TO 'subnotatio'@'%';
+            GRANT ALL ON subnotatio_test.* TO 'subnotatio'@'%';"
+
+if ! listening 14330; then
+    mono stubs/SqlServer/bin/Debug/net48/SqlServerStandIn.exe 14330 > .run/sqlserver.log 2>&1 &
+fi
+
+if ! listening 2525; then
+    mkdir -p .run/mail/new .run/mail/cur .run/mail/tmp
+    /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox .run/mail > .run/smtp.log 2>&1 &
+fi
+
+for port in 14330 2525; do
+    for _ in $(seq 30); do listening $port && break; sleep 1; done
+done
+
+# The example signs with this certificate; Mono reads only the old PKCS#12 format.
+if [ ! -e .run/demo.pfx ]; then
+    openssl req -x509 -newkey rsa:2048 -nodes -subj "/CN=Subnotatio demo" -days 3650 \
+        -keyout .run/demo.key -out .run/demo.crt 2>/dev/null
+    openssl pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 \
+        -inkey .run/demo.key -in .run/demo.crt -passout pass:subnotatio -out .run/demo.pfx
+fi
