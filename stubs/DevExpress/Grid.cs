@@ -55,10 +55,25 @@ namespace DevExpress.XtraGrid.Columns
 
 namespace DevExpress.XtraGrid
 {
-    /// <summary>Hosts its main view, which shows the rows of DataSource.</summary>
+    /// <summary>
+    /// Hosts its main view, which shows the rows of DataSource once the grid is first shown; before
+    /// that (in the form's Load) the view has no rows and no focused row.
+    /// </summary>
     public class GridControl : UserControl, ISupportInitialize
     {
         private object dataSource;
+
+        internal bool Loaded { get; private set; }
+
+        protected override void OnVisibleChanged(EventArgs e)
+        {
+            base.OnVisibleChanged(e);
+            if (Visible && !Loaded)
+            {
+                Loaded = true;
+                MainView?.RefreshData();
+            }
+        }
 
         public object DataSource
         {
@@ -257,7 +272,7 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
         /// </summary>
         public override void RefreshData()
         {
-            var source = ((gridControl?.DataSource as IList) ?? new object[0]).Cast<object>().ToList();
+            var source = ((gridControl != null && gridControl.Loaded ? gridControl.DataSource as IList : null) ?? new object[0]).Cast<object>().ToList();
             object focusedRow = GetRow(focused);
             var ordered = rows.Where(source.Contains).Concat(source.Where(r => !rows.Contains(r))).ToList();
             foreach (GridColumnSortInfo sort in Enumerable.Reverse(SortInfo))
