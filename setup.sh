@@ -20,8 +20,9 @@ listening() { (echo > "/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 if [ ! -e /tmp/.X11-unix/X99 ]; then
     Xvfb :99 -screen 0 1280x1024x24 > .run/xvfb.log 2>&1 &
     sleep 1
-    DISPLAY=:99 openbox > .run/openbox.log 2>&1 &
 fi
+# A window manager activates the window, as on a desktop; /noui closes the program on activation.
+pgrep -x openbox > /dev/null || DISPLAY=:99 openbox > .run/openbox.log 2>&1 &
 
 if ! mariadb-admin ping --silent 2>/dev/null; then
     mkdir -p /run/mysqld && chown mysql:mysql /run/mysqld
