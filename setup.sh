@@ -2,7 +2,7 @@
 # Installs what the programs, the example and the tests need (Debian packages), builds everything
 # and starts the services on this machine, each once: Xvfb with a window manager on :99, MariaDB
 # (database user subnotatio), the SQL Server stand-in on 127.0.0.1:14330 and aiosmtpd on
-# 127.0.0.1:2525 (messages kept in .run/mail). Run as root from the repository's root.
+# 127.0.0.1:2525 (messages kept in /tmp/subnotatio-mail/new). Run as root from the repository's root.
 set -euo pipefail
 cd "$(dirname "$0")"
 mkdir -p .run
@@ -38,8 +38,7 @@ if ! listening 14330; then
 fi
 
 if ! listening 2525; then
-    mkdir -p .run/mail/new .run/mail/cur .run/mail/tmp
-    /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox .run/mail > .run/smtp.log 2>&1 &
+    /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox /tmp/subnotatio-mail > .run/smtp.log 2>&1 &
 fi
 
 for port in 14330 2525; do

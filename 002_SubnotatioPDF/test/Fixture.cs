@@ -61,7 +61,7 @@ public static class Fixture
     }
 
     public static List<MimeMessage> Mails(string tag) =>
-        Directory.GetFiles(Path.Combine(Root, ".run", "mail", "new")).Select(f => MimeMessage.Load(f))
+        Directory.GetFiles("/tmp/subnotatio-mail/new").Select(f => MimeMessage.Load(f))
             .Where(m => m.Subject.Contains(tag)).ToList();
 
     /// <summary>A document of a company, with an id no other test run has used in the PDF store.</summary>
