@@ -305,6 +305,8 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
         {
             for (int i = 0; i < items.Count; i++)
                 items[i].BackColor = i == focused ? SystemColors.Highlight : SystemColors.Window;
+            if (focused >= 0 && focused < items.Count)
+                panel.ScrollControlIntoView(items[focused]);
         }
 
         private GridColumn ImageColumn(WinExplorerViewStyle style)
