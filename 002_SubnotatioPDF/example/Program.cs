@@ -166,7 +166,7 @@ namespace SubnotatioEjemplo
         }
 
         /// <summary>Encrypts as Crypto.DecryptStringAES reads: Base64 of IV and AES-CBC under SHA-256(secret).</summary>
-        private static string Cifrar(string texto, string secreto)
+        public static string Cifrar(string texto, string secreto)
         {
             using (Aes aes = Aes.Create())
             using (SHA256 sha = SHA256.Create())

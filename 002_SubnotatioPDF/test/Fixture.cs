@@ -7,8 +7,6 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
-using System.Security.Cryptography;
-using System.Text;
 using MimeKit;
 using SubnotatioModel;
 using SubnotatioPDF;
@@ -151,18 +149,5 @@ public static class Fixture
         Run("pdftoppm", $"-r 72 -f {page} -l {page} -png -singlefile {file} {file}");
         using (var picture = Image.FromFile(file + ".png"))
             return new Bitmap(picture);
-    }
-
-    /// <summary>Encrypts as the company's PrivateKey is kept: Base64 of IV and AES-CBC under SHA-256(secret).</summary>
-    public static string Encrypt(string text, string secret)
-    {
-        using (Aes aes = Aes.Create())
-        using (SHA256 sha = SHA256.Create())
-        {
-            aes.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(secret));
-            byte[] data = Encoding.UTF8.GetBytes(text);
-            using (ICryptoTransform encryptor = aes.CreateEncryptor())
-                return Convert.ToBase64String(aes.IV.Concat(encryptor.TransformFinalBlock(data, 0, data.Length)).ToArray());
-        }
     }
 }

@@ -121,7 +121,7 @@ public class MailTests
         doc.Empresas.Sello = Fixture.Png(Color.Blue, Color.Blue);
         doc.Empresas.FirmarDocumentos = true;
         doc.Empresas.PathCertifcadoX509 = certificate;
-        doc.Empresas.PrivateKey = Fixture.Encrypt("subnotatio", "CRYPTO_KEY_PLACEHOLDER");
+        doc.Empresas.PrivateKey = SubnotatioEjemplo.Program.Cifrar("subnotatio", "CRYPTO_KEY_PLACEHOLDER");
         doc.Empresas.PoblacionFirma = "Madrid";
         Fixture.AddSigner(doc, 1, "T");
         Pagina pagina = Fixture.AddPage(doc, 1);

@@ -89,7 +89,7 @@ public class PagesTests
     [Fact]
     public void DecryptStringAESReadsAPasswordEncryptedWithTheSharedSecret()
     {
-        string cipher = Fixture.Encrypt("contraseña del certificado", "CRYPTO_KEY_PLACEHOLDER");
+        string cipher = SubnotatioEjemplo.Program.Cifrar("contraseña del certificado", "CRYPTO_KEY_PLACEHOLDER");
         Assert.Equal("contraseña del certificado", Crypto.DecryptStringAES(cipher, "CRYPTO_KEY_PLACEHOLDER"));
     }
 }
