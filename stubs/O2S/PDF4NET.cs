@@ -111,7 +111,7 @@ namespace O2S.Components.PDF4NET
             pages.Add(new PDFPage(owner, copy));
         }
 
-        public int IndexOf(PDFPage page) { return pages.IndexOf(page); }
+        internal int IndexOf(PDFPage page) { return pages.IndexOf(page); }
         public IEnumerator<PDFPage> GetEnumerator() { return pages.GetEnumerator(); }
         IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
     }

@@ -1,7 +1,7 @@
 // Stand-in for the SQL Server PDF store: the table DocumentosPDF and its procedures, kept in
 // memory while the stand-in runs. It runs the statements and procedures that PDF.cs sends, no
 // more: SELECT (columns or count(*)), DELETE and INSERT on DocumentosPDF, with "col = value"
-// conditions joined by AND, where a value is a @parameter, a number or a 'string'.
+// conditions joined by AND, where a value is a @parameter or a number.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -77,7 +77,7 @@ namespace SqlServerStandIn
                     string cols = m.Groups["cols"].Value.Trim();
                     if (Regex.IsMatch(cols, @"^count\s*\(\s*\*\s*\)$", RegexOptions.IgnoreCase))
                         return new Result { Columns = new[] { "" }, Types = new[] { typeof(int) }, Rows = { new object[] { found.Count } }, Count = 1 };
-                    string[] names = cols == "*" ? Schema.Keys.ToArray() : cols.Split(',').Select(c => Column(c.Trim())).ToArray();
+                    string[] names = cols.Split(',').Select(c => Column(c.Trim())).ToArray();
                     return new Result
                     {
                         Columns = names,
@@ -146,21 +146,14 @@ namespace SqlServerStandIn
             return found.ToList();
         }
 
-        /// <summary>A @parameter, a number or a 'string', as the column's type.</summary>
+        /// <summary>A @parameter or a number, as the column's type.</summary>
         private static object Value(string col, string text, Dictionary<string, object> parameters)
         {
             object value;
-            if (text.StartsWith("@"))
-            {
-                if (!parameters.TryGetValue(text, out value))
-                    throw new SqlError(137, "Must declare the scalar variable \"" + text + "\".");
-            }
-            else if (text.StartsWith("'") && text.EndsWith("'") && text.Length > 1)
-                value = text.Substring(1, text.Length - 2).Replace("''", "'");
-            else if (text.Equals("NULL", StringComparison.OrdinalIgnoreCase))
-                value = null;
-            else
+            if (!text.StartsWith("@"))
                 value = long.Parse(text);
+            else if (!parameters.TryGetValue(text, out value))
+                throw new SqlError(137, "Must declare the scalar variable \"" + text + "\".");
             return value == null || Schema[col] == typeof(byte[]) ? value : Convert.ChangeType(value, Schema[col]);
         }
 

@@ -1,7 +1,7 @@
 // Stand-in for SQL Server: a small TDS 7.4 server on 127.0.0.1 that answers the SqlClient of Mono
 // (System.Data.SqlClient) for the PDF store that PDF.cs uses. It logs in any user without
-// encryption and runs SQL batches and RPC calls (sp_executesql and stored procedures) against a
-// PdfStore. Start: mono SqlServerStandIn.exe PORT
+// encryption and runs RPC calls (sp_executesql with its parameters, and stored procedures) against
+// a PdfStore. Start: mono SqlServerStandIn.exe PORT
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -48,7 +48,6 @@ namespace SqlServerStandIn
                         {
                             case 0x12: Send(stream, PreLogin()); break;
                             case 0x10: Send(stream, Login()); break;
-                            case 0x01: Send(stream, Batch(message)); break;
                             case 0x03: Send(stream, Rpc(message)); break;
                             case 0x06: Send(stream, Done(0xFD, 0x20, 0, 0)); break;
                             default: Send(stream, Error(0xFD, new SqlError(4002, "Unsupported TDS packet type " + type + "."))); break;
@@ -136,21 +135,6 @@ namespace SqlServerStandIn
             return w.ToArray();
         }
 
-        private static byte[] Batch(byte[] message)
-        {
-            var r = new BinaryReader(new MemoryStream(message));
-            r.ReadBytes(r.ReadInt32() - 4);
-            string sql = Unicode.GetString(r.ReadBytes(message.Length - (int)r.BaseStream.Position));
-            try
-            {
-                return Answer(Store.Execute(sql, new Dictionary<string, object>()), 0xFD);
-            }
-            catch (SqlError e)
-            {
-                return Error(0xFD, e);
-            }
-        }
-
         /// <summary>sp_executesql (a statement with its parameters) or a stored procedure of the store.</summary>
         private static byte[] Rpc(byte[] message)
         {
@@ -176,7 +160,7 @@ namespace SqlServerStandIn
                 else
                     result = Store.Call(procedure, values.ToDictionary(v => v.Key, v => v.Value, StringComparer.OrdinalIgnoreCase));
                 var w = new Tokens();
-                w.Bytes(Answer(result, 0xFF));
+                w.Bytes(Answer(result));
                 w.Byte(0x79);
                 w.Int(0);
                 w.Bytes(Done(0xFE, 0, 0, 0));
@@ -188,38 +172,22 @@ namespace SqlServerStandIn
             }
         }
 
-        /// <summary>A parameter's value after its TYPE_INFO: integers, bits, character and binary types.</summary>
+        /// <summary>A parameter's value after its TYPE_INFO: the character and binary types SqlClient sends.</summary>
         private static object Value(BinaryReader r)
         {
             byte type = r.ReadByte();
+            ushort max = r.ReadUInt16();
             switch (type)
             {
-                case 0x26: // INTN
-                case 0x68: // BITN
-                {
-                    r.ReadByte();
-                    byte[] b = r.ReadBytes(r.ReadByte());
-                    if (b.Length == 0)
-                        return null;
-                    if (type == 0x68)
-                        return b[0] != 0;
-                    return b.Length == 8 ? BitConverter.ToInt64(b, 0) : b.Length == 4 ? BitConverter.ToInt32(b, 0) : b.Length == 2 ? BitConverter.ToInt16(b, 0) : (object)b[0];
-                }
                 case 0xE7: // NVARCHAR
-                case 0xEF: // NCHAR
                 case 0xA7: // VARCHAR
-                case 0xAF: // CHAR
                 {
-                    ushort max = r.ReadUInt16();
                     r.ReadBytes(5);
                     byte[] b = Variable(r, max);
-                    if (b == null)
-                        return null;
-                    return (type == 0xE7 || type == 0xEF ? Unicode : Encoding.GetEncoding(1252)).GetString(b);
+                    return b == null ? null : (type == 0xE7 ? Unicode : Encoding.GetEncoding(1252)).GetString(b);
                 }
                 case 0xA5: // VARBINARY
-                case 0xAD: // BINARY
-                    return Variable(r, r.ReadUInt16());
+                    return Variable(r, max);
                 default:
                     throw new IOException("Unsupported parameter type 0x" + type.ToString("X2") + ".");
             }
@@ -241,8 +209,8 @@ namespace SqlServerStandIn
             return value.ToArray();
         }
 
-        /// <summary>The result set, if any, and a DONE (0xFD) or DONEINPROC (0xFF) with the row count.</summary>
-        private static byte[] Answer(Result result, byte done)
+        /// <summary>The result set, if any, and a DONEINPROC with the row count.</summary>
+        private static byte[] Answer(Result result)
         {
             var w = new Tokens();
             if (result.Columns != null)
@@ -268,7 +236,7 @@ namespace SqlServerStandIn
                         w.Cell(result.Types[i], row[i]);
                 }
             }
-            w.Bytes(Done(done, done == 0xFF ? 0x11 : 0x10, result.Columns != null ? 0xC1 : 0xC3, result.Count));
+            w.Bytes(Done(0xFF, 0x11, result.Columns != null ? 0xC1 : 0xC3, result.Count));
             return w.ToArray();
         }
 
