@@ -38,6 +38,11 @@ namespace DevExpress.XtraGrid.Columns
         {
             return row == null ? null : TypeDescriptor.GetProperties(row)[FieldName].GetValue(row);
         }
+
+        internal void SetValue(object row, object value)
+        {
+            TypeDescriptor.GetProperties(row)[FieldName].SetValue(row, value);
+        }
     }
 
     public class GridColumnSortInfo
@@ -253,7 +258,7 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
         public void SetRowCellValue(int rowHandle, GridColumn column, object value)
         {
             object row = GetRow(rowHandle);
-            TypeDescriptor.GetProperties(row)[column.FieldName].SetValue(row, value);
+            column.SetValue(row, value);
             RefreshData();
         }
 
@@ -367,7 +372,7 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
             if (OptionsView.ShowCheckBoxes && ColumnSet.CheckBoxColumn != null)
             {
                 var check = new CheckBox { AutoSize = true, Checked = Convert.ToBoolean(ColumnSet.CheckBoxColumn.GetValue(row)) };
-                check.CheckedChanged += (s, e) => TypeDescriptor.GetProperties(row)[ColumnSet.CheckBoxColumn.FieldName].SetValue(row, check.Checked);
+                check.CheckedChanged += (s, e) => ColumnSet.CheckBoxColumn.SetValue(row, check.Checked);
                 item.Controls.Add(check);
             }
             item.Controls.Add(new PictureBox { Size = imageSize, SizeMode = PictureBoxSizeMode.Zoom, Image = imageColumn?.GetValue(row) as Image });
