@@ -69,7 +69,8 @@ namespace SqlServerStandIn
                 if (header == null)
                     return null;
                 type = header[0];
-                message.Write(ReadExactly(stream, ((header[2] << 8) | header[3]) - 8), 0, ((header[2] << 8) | header[3]) - 8);
+                int length = ((header[2] << 8) | header[3]) - 8;
+                message.Write(ReadExactly(stream, length), 0, length);
                 if ((header[1] & 0x01) != 0)
                     return message.ToArray();
             }
