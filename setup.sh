@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Installs what the programs, the example and the tests need (Debian packages), builds everything
-# and starts the services on this machine, each once: Xvfb with a window manager on :99, MariaDB
+# and starts the services on this machine, each once: Xvfb with a window manager on a free display, MariaDB
 # (database user subnotatio), the SQL Server stand-in on 127.0.0.1:14330 and aiosmtpd on
 # 127.0.0.1:2525 (messages kept in /tmp/subnotatio-mail/new). Run as root from the repository's root.
 set -euo pipefail
@@ -17,12 +17,15 @@ dotnet build Subnotatio.slnx -nologo -v q
 
 listening() { (echo > "/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 
-if [ ! -e /tmp/.X11-unix/X99 ]; then
-    Xvfb :99 -screen 0 1280x1024x24 > .run/xvfb.log 2>&1 &
-    sleep 1
+# Xvfb takes the first free display and writes its number into .run/display, which test.sh reads.
+if ! { [ -s .run/display ] && kill -0 "$(cat .run/xvfb.pid 2>/dev/null)" 2>/dev/null; }; then
+    rm -f .run/display
+    Xvfb -displayfd 3 -screen 0 1280x1024x24 3> .run/display > .run/xvfb.log 2>&1 &
+    echo $! > .run/xvfb.pid
+    for _ in $(seq 30); do [ -s .run/display ] && break; sleep 1; done
+    # A window manager activates the window, as on a desktop; /noui closes the program on activation.
+    DISPLAY=:$(cat .run/display) openbox > .run/openbox.log 2>&1 &
 fi
-# A window manager activates the window, as on a desktop; /noui closes the program on activation.
-pgrep -x openbox > /dev/null || DISPLAY=:99 openbox > .run/openbox.log 2>&1 &
 
 if ! mariadb-admin ping --silent 2>/dev/null; then
     mkdir -p /run/mysqld && chown mysql:mysql /run/mysqld

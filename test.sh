@@ -4,7 +4,7 @@
 set -uo pipefail
 cd "$(dirname "$0")"
 bash setup.sh || exit 1
-export DISPLAY=:99
+export DISPLAY=:$(cat .run/display)
 dotnet test Subnotatio.slnx 2>&1 | tee .run/test.log
 status=${PIPESTATUS[0]}
 total() { grep -oE "$1: +[0-9]+" .run/test.log | awk '{ n += $2 } END { print n + 0 }'; }

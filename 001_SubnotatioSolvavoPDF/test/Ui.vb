@@ -4,7 +4,7 @@ Imports System.Reflection
 
 ''' <summary>
 ''' Drives frmSolvavo as the program joins it, on the display that DISPLAY names (setup.sh starts
-''' Xvfb with openbox on :99): its command line, the message boxes it shows (read and answered)
+''' Xvfb with openbox on the display of .run/display): its command line, the message boxes it shows (read and answered)
 ''' and the bar items it clicks.
 ''' </summary>
 Public Module Ui

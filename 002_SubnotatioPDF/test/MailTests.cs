@@ -85,6 +85,7 @@ public class MailTests
         {
             ctx.Documento.Add(doc);
             ctx.SaveChanges();
+            Fixture.Pdf.CopiaAFileStream(null, doc, new MemoryStream(signed));
             Fixture.StoreSigned(doc, signed);
             Assert.True(Fixture.Pdf.SendPdf(ctx, doc));
         }
