@@ -23,6 +23,7 @@ if ! { [ -s .run/display ] && kill -0 "$(cat .run/xvfb.pid 2>/dev/null)" 2>/dev/
     Xvfb -displayfd 3 -screen 0 1280x1024x24 3> .run/display > .run/xvfb.log 2>&1 &
     echo $! > .run/xvfb.pid
     for _ in $(seq 30); do [ -s .run/display ] && break; sleep 1; done
+    [ -s .run/display ] || { cat .run/xvfb.log; exit 1; }
     # A window manager activates the window, as on a desktop; /noui closes the program on activation.
     DISPLAY=:$(cat .run/display) openbox > .run/openbox.log 2>&1 &
 fi
