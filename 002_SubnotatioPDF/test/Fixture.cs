@@ -8,6 +8,7 @@ using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using MimeKit;
+using O2S.Components.PDFRender4NET;
 using SubnotatioModel;
 using SubnotatioPDF;
 using Xunit;
@@ -146,8 +147,7 @@ public static class Fixture
     {
         string file = Path.GetTempFileName();
         File.WriteAllBytes(file, pdf);
-        Run("pdftoppm", $"-r 72 -f {page} -l {page} -png -singlefile {file} {file}");
-        using (var picture = Image.FromFile(file + ".png"))
-            return new Bitmap(picture);
+        using (PDFFile rendered = PDFFile.Open(file))
+            return rendered.GetPageImage(page - 1, 72);
     }
 }
