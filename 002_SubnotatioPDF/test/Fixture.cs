@@ -17,12 +17,12 @@ using Xunit;
 
 /// <summary>
 /// What the tests share: the library as a caller makes it (the PDF store stand-in on
-/// 127.0.0.1:14330, the test database of App.config, aiosmtpd on 127.0.0.1:2525, all started by
+/// 127.0.0.1:14330 with its own database, the test database of App.config, aiosmtpd on 127.0.0.1:2525, all started by
 /// setup.sh), the repository's test PDFs, pictures, entity graphs and the mails received.
 /// </summary>
 public static class Fixture
 {
-    public const string Store = "Server=127.0.0.1,14330;Database=SubnotatioPDF;User Id=test;Password=test";
+    public const string Store = "Server=127.0.0.1,14330;Database=SubnotatioPDF_test;User Id=test;Password=test";
     public static readonly PDF Pdf = new PDF("YOUR-PDF4NET-SERIAL", "YOUR-PDFVIEW4WIN-SERIAL", Store);
     public static readonly string Root = FindRoot(AppDomain.CurrentDomain.BaseDirectory);
     private static readonly Random Ids = new Random();

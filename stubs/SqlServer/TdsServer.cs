@@ -1,7 +1,7 @@
 // Stand-in for SQL Server: a small TDS 7.4 server on 127.0.0.1 that answers the SqlClient of Mono
 // (System.Data.SqlClient) for the PDF store that PDF.cs uses. It logs in any user without
 // encryption and runs RPC calls (sp_executesql with its parameters, and stored procedures) against
-// a PdfStore. Start: mono SqlServerStandIn.exe PORT
+// the PdfStore of the database that the login names, one per database. Start: mono SqlServerStandIn.exe PORT
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -16,7 +16,7 @@ namespace SqlServerStandIn
     public static class TdsServer
     {
         private const int PacketSize = 4096;
-        private static readonly PdfStore Store = new PdfStore();
+        private static readonly Dictionary<string, PdfStore> Stores = new Dictionary<string, PdfStore>(StringComparer.OrdinalIgnoreCase);
         private static readonly Encoding Unicode = Encoding.Unicode;
         // Latin1_General_CI_AS: LCID 1033 with its sort flags, code page 1252.
         private static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 };
@@ -42,13 +42,14 @@ namespace SqlServerStandIn
                 {
                     byte type;
                     byte[] message;
+                    PdfStore store = null;
                     while ((message = Read(stream, out type)) != null)
                     {
                         switch (type)
                         {
                             case 0x12: Send(stream, PreLogin()); break;
-                            case 0x10: Send(stream, Login()); break;
-                            case 0x03: Send(stream, Rpc(message)); break;
+                            case 0x10: Send(stream, Login(message, out store)); break;
+                            case 0x03: Send(stream, Rpc(store, message)); break;
                             case 0x06: Send(stream, Done(0xFD, 0x20, 0, 0)); break;
                             default: Send(stream, Error(0xFD, new SqlError(4002, "Unsupported TDS packet type " + type + "."))); break;
                         }
@@ -118,10 +119,17 @@ namespace SqlServerStandIn
             return w.ToArray();
         }
 
-        private static byte[] Login()
+        /// <summary>Logs in to the database that LOGIN7 names (ibDatabase and cchDatabase at 68 and 70).</summary>
+        private static byte[] Login(byte[] message, out PdfStore store)
         {
+            string database = Unicode.GetString(message, BitConverter.ToUInt16(message, 68), BitConverter.ToUInt16(message, 70) * 2);
+            lock (Stores)
+            {
+                if (!Stores.TryGetValue(database, out store))
+                    Stores[database] = store = new PdfStore();
+            }
             var w = new Tokens();
-            w.EnvChange(1, Unicode.GetBytes("SubnotatioPDF"), true);
+            w.EnvChange(1, Unicode.GetBytes(database), true);
             w.EnvChange(7, Collation, false);
             w.EnvChange(4, Unicode.GetBytes(PacketSize.ToString()), true);
             byte[] name = Unicode.GetBytes("SQL Server stand-in");
@@ -137,7 +145,7 @@ namespace SqlServerStandIn
         }
 
         /// <summary>sp_executesql (a statement with its parameters) or a stored procedure of the store.</summary>
-        private static byte[] Rpc(byte[] message)
+        private static byte[] Rpc(PdfStore store, byte[] message)
         {
             var r = new BinaryReader(new MemoryStream(message));
             r.ReadBytes(r.ReadInt32() - 4);
@@ -157,9 +165,9 @@ namespace SqlServerStandIn
             {
                 Result result;
                 if (procedure == "sp_executesql")
-                    result = Store.Execute((string)values[0].Value, values.Skip(2).ToDictionary(v => v.Key, v => v.Value, StringComparer.OrdinalIgnoreCase));
+                    result = store.Execute((string)values[0].Value, values.Skip(2).ToDictionary(v => v.Key, v => v.Value, StringComparer.OrdinalIgnoreCase));
                 else
-                    result = Store.Call(procedure, values.ToDictionary(v => v.Key, v => v.Value, StringComparer.OrdinalIgnoreCase));
+                    result = store.Call(procedure, values.ToDictionary(v => v.Key, v => v.Value, StringComparer.OrdinalIgnoreCase));
                 var w = new Tokens();
                 w.Bytes(Answer(result));
                 w.Byte(0x79);
