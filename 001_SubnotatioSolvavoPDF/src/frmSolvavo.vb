@@ -44,9 +44,12 @@ Public Class frmSolvavo
     Public Sub Solvavo(ByVal Fichero As String)
 
         Dim lx As String = "Inicio"
+        ' Every document opened here, the output first, is disposed in Finally.
+        Dim lstPdfAbiertos As New List(Of PDFDocument)
         Try
             ' Create a new PDF file.
             Dim pdfDocumentOut As New PDFDocument()
+            lstPdfAbiertos.Add(pdfDocumentOut)
             Dim pdfDocument1 As PDFDocument = Nothing
             pdfDocumentOut.SerialNumber = My.Settings.SerialPDF4Net
             ' The output follows the order of lstPdfOrigen, which the move up and down handlers
@@ -54,6 +57,7 @@ Public Class frmSolvavo
             For Each doc As PDFOrigen In lstPdfOrigen
                 lx = doc.PathPdf
                 pdfDocument1 = New PDFDocument(doc.PathPdf)
+                lstPdfAbiertos.Add(pdfDocument1)
 
                 ' Pages are copied by position: entry i of PaginasImg must stand for page i of the
                 ' source file, so every entry advances the counter, chosen or not.
@@ -65,11 +69,8 @@ Public Class frmSolvavo
                     ipagin += 1
                 Next
             Next
-            ' The output is saved and disposed only after every source has been read.
+            ' The output is saved only after every source has been read.
             pdfDocumentOut.Save(Fichero)
-            pdfDocumentOut.Dispose()
-
-            pdfDocument1.Dispose()
 
 
             ' In unattended mode only the completion message is suppressed; the error box below is
@@ -81,6 +82,10 @@ Public Class frmSolvavo
             End If
         Catch ex As Exception
             MessageBox.Show("Fundiendo: " & lx & "_" & ex.Message)
+        Finally
+            For Each pdfAbierto As PDFDocument In lstPdfAbiertos
+                pdfAbierto.Dispose()
+            Next
         End Try
 
     End Sub
@@ -311,6 +316,10 @@ Public Class frmSolvavo
             ' makes CInt throw, and the error is rethrown below.
             If (ExtractName <> "") Then
                 Dim ElDoc As PDFOrigen = lstPdfOrigen(0)
+                ' AddFile may have checked every page already, so all are cleared first.
+                For Each pgi As PdfOrigenPagina In lstPdfOrigen.SelectMany(Function(d) d.PaginasImg)
+                    pgi.Seleccionado = False
+                Next
                 Dim lstPagi() As String = ExtractName.Split(",".ToArray().First())
                 Dim ipagi As Integer
                 For Each paginaS As String In lstPagi
