@@ -32,6 +32,9 @@ public static class Fixture
 
     public static string Data(string name) => Path.Combine(Root, "testdata", name);
 
+    /// <summary>The files Path.GetTempFileName has made; only this project's tests make them.</summary>
+    public static string[] TempFiles() => Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp");
+
     /// <summary>The SMTP settings the library reads, pointing at port (aiosmtpd's when not given).</summary>
     public static void Smtp(int port = 2525)
     {

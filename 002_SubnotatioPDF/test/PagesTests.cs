@@ -66,7 +66,9 @@ public class PagesTests
         }
 
         // By column: order 1 (empty, signed), order 2, seal (Tipo 1); no order at (50, 140).
+        string[] temp = Fixture.TempFiles();
         Assert.Equal(new[] { "red", "white", "white", "blue", "white", "white" }, Colors(1));
+        Assert.Empty(Fixture.TempFiles().Except(temp));
         Assert.Equal(new[] { "white", "white", "red", "blue", "white", "white" }, Colors(2));
         var unknown = Assert.Throws<Exception>(() => Fixture.Pdf.Actualizar(-1, images, 1));
         Assert.Equal("Nº de página inexistente", unknown.Message);

@@ -32,7 +32,9 @@ public class StoreTests
         Assert.True(Fixture.Pdf.CopiaAFileStream(null, doc, new MemoryStream(original)));
         Assert.True(Fixture.Pdf.CopiaAFileStream(null, other, new MemoryStream(original)));
         Assert.True(Fixture.Pdf.CopiaAFileStream(null, null, new MemoryStream(signed), true, plantilla));
+        string[] temp = Fixture.TempFiles();
         Assert.Equal(original, Fixture.Pdf.getPDFDocument(null, doc, false).ToArray());
+        Assert.Empty(Fixture.TempFiles().Except(temp));
         Assert.Equal(signed, Fixture.Pdf.getPDFPlantilla(null, plantilla).ToArray());
         Assert.StartsWith("PDF.getPDFDocument: ", Assert.Throws<Exception>(() => Fixture.Pdf.getPDFDocument(null, doc, true)).Message);
         Assert.StartsWith("PDF.getPDFPlantilla: ", Assert.Throws<Exception>(() => Fixture.Pdf.getPDFPlantilla(null, new Plantillas { PlantillaId = -1 })).Message);

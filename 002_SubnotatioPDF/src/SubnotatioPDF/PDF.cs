@@ -89,6 +89,8 @@ namespace SubnotatioPDF
                     pag.ImagenConFirmas = imageToByteArray(img1);
                     pag.ImagenConFirmasHeight = img1.Height;
                     pag.ImagenConFirmasWidth = img1.Width;
+                    img1.Dispose();
+                    File.Delete(s);
                     ctx.SaveChanges();
                     return true;
                 }
@@ -189,6 +191,7 @@ namespace SubnotatioPDF
 
                 msOut = new MemoryStream();
                 fImage.Save(msOut, System.Drawing.Imaging.ImageFormat.Png);
+                fImage.Dispose();
                 int i = -1;
                 foreach (Pagina pag in doc.Pagina.OrderBy(o => o.NumeroPagina))
                 {
@@ -226,6 +229,7 @@ namespace SubnotatioPDF
                 Image fImage = Image.FromFile(Path.Combine("Images", "FirmarAqui2.png"));
                 msImg = new MemoryStream();
                 fImage.Save(msImg, System.Drawing.Imaging.ImageFormat.Png);
+                fImage.Dispose();
 
                 foreach (FirmaPagina fp in Pag.FirmaPagina)
                 {
@@ -325,6 +329,7 @@ namespace SubnotatioPDF
                     }
 
                 }
+                msImg.Dispose();
                 return true;
 
             }
@@ -647,6 +652,7 @@ namespace SubnotatioPDF
                     }
                     if (enviarCorreo)
                     {
+                        m.Dispose();
                         m = new MailMessage(doc.mailSolicitante, destinatario.email);
 
                         m.Subject = "Firma completada: " + doc.Asunto;
@@ -701,6 +707,7 @@ namespace SubnotatioPDF
                     }
                 }
 
+                m.Dispose();
                 m = new MailMessage(doc.mailSolicitante, doc.mailSolicitante);
                 m.IsBodyHtml = true;
                 m.Subject = "Notificación de documento firmado: " + doc.Asunto;
@@ -758,7 +765,7 @@ namespace SubnotatioPDF
                     plantillaError = doc.Plantillas.Plantilla;
 
                 string error = "Error enviando documento firmado:" + ex.Message + " Documento firmado enviado nº: " + doc.DocumentoId + ". Referencia: " + doc.Referencia + ". Plantilla: " + plantillaError + ". Empresa: " + doc.Empresas.RazonSocial + ". " + doc.DocumentoFirmantes.Count.ToString() + " Firmantes.";
-                SubnotatioDBEntitiesContext.GrabaLog(ctx, doc.DocumentoId, error, "", "", "OK");
+                SubnotatioDBEntitiesContext.GrabaLog(ctx, doc.DocumentoId, error, "", "", ex.Message);
                 throw new Exception("Enviando correo: " + ex.Message);
             }
             finally
@@ -816,7 +823,7 @@ namespace SubnotatioPDF
                     command.Parameters.AddWithValue("@name", name);
                     SqlDataReader rdr = command.ExecuteReader();
                     rdr.Read();
-                    var pathName = Path.GetTempFileName();
+                    var pathName = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
                     byte[] file = (byte[])rdr[0];
                     rdr.Close();
                     var ms = new MemoryStream(file);
@@ -848,7 +855,7 @@ namespace SubnotatioPDF
                     command.Parameters.AddWithValue("@name", pathName);
                     SqlDataReader rdr = command.ExecuteReader();
                     rdr.Read();
-                    var name = Path.GetTempFileName();
+                    var name = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
 
                     byte[] file = (byte[])rdr[0];
                     rdr.Close();
