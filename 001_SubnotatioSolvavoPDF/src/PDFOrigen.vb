@@ -38,8 +38,7 @@ Public Class PDFOrigen
         Try
             PathPdf = FicheroPDF
             Dim lPDF As New SubnotatioPDF.PDF(My.Settings.SerialPDF4Net, My.Settings.SerialPDF4WIN, My.Settings.SubnotatioPath)
-            Dim lImgs As New List(Of Image)
-            lImgs = lPDF.getPagesAsImages(FicheroPDF)
+            Dim lImgs As List(Of Image) = lPDF.getPagesAsImages(FicheroPDF)
             PaginasImg = New List(Of PdfOrigenPagina)
             ' Pages count from 1, so the third image gets Texto "3".
             Dim lPag As Integer = 1

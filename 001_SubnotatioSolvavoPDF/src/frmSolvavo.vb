@@ -43,7 +43,7 @@ Public Class frmSolvavo
 
     Public Sub Solvavo(ByVal Fichero As String)
 
-        Dim lx As String = "Inicio"
+        Dim paso As String = "Inicio"
         ' Every document opened here, the output first, is disposed in Finally.
         Dim lstPdfAbiertos As New List(Of PDFDocument)
         Try
@@ -55,7 +55,7 @@ Public Class frmSolvavo
             ' The output follows the order of lstPdfOrigen, which the move up and down handlers
             ' keep in step with the grid's display order.
             For Each doc As PDFOrigen In lstPdfOrigen
-                lx = doc.PathPdf
+                paso = doc.PathPdf
                 pdfDocument1 = New PDFDocument(doc.PathPdf)
                 lstPdfAbiertos.Add(pdfDocument1)
 
@@ -81,7 +81,7 @@ Public Class frmSolvavo
                                 "de los distintos documentos.", "Fin", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         Catch ex As Exception
-            MessageBox.Show("Fundiendo: " & lx & "_" & ex.Message)
+            MessageBox.Show("Fundiendo: " & paso & "_" & ex.Message)
         Finally
             For Each pdfAbierto As PDFDocument In lstPdfAbiertos
                 pdfAbierto.Dispose()
@@ -90,7 +90,7 @@ Public Class frmSolvavo
 
     End Sub
 
-    Private Sub BarButtonItem1_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdNuevo.ItemClick
+    Private Sub cmdNuevo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdNuevo.ItemClick
         Try
 
             Dim nombres() As String
@@ -143,9 +143,7 @@ Public Class frmSolvavo
             If lstPdfOrigen.Count = 0 Then
                 iOrden = 0
             Else
-                iOrden = lstPdfOrigen.Max(Function(o)
-                                              Return o.Orden
-                                          End Function) + 1
+                iOrden = lstPdfOrigen.Max(Function(o) o.Orden) + 1
             End If
 
             DocImg = New PDFOrigen(Fichero)
@@ -173,7 +171,7 @@ Public Class frmSolvavo
 
     End Sub
 
-    Private Sub BarButtonItem2_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdBorrar.ItemClick
+    Private Sub cmdBorrar_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdBorrar.ItemClick
 
 
         If MessageBox.Show("¿Quitar de la lista?", "Quitar", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
@@ -320,7 +318,7 @@ Public Class frmSolvavo
                 For Each pgi As PdfOrigenPagina In lstPdfOrigen.SelectMany(Function(d) d.PaginasImg)
                     pgi.Seleccionado = False
                 Next
-                Dim lstPagi() As String = ExtractName.Split(",".ToArray().First())
+                Dim lstPagi() As String = ExtractName.Split(","c)
                 Dim ipagi As Integer
                 For Each paginaS As String In lstPagi
                     ipagi = CInt(paginaS) - 1
@@ -345,7 +343,7 @@ Public Class frmSolvavo
         End Try
     End Sub
 
-    Private Sub GridView2_FocusedRowChanged_1(sender As Object, e As FocusedRowChangedEventArgs) Handles WinExplorerView2.FocusedRowChanged
+    Private Sub WinExplorerView2_FocusedRowChanged(sender As Object, e As FocusedRowChangedEventArgs) Handles WinExplorerView2.FocusedRowChanged
         CargarDetalle()
     End Sub
 
@@ -412,7 +410,7 @@ Public Class frmSolvavo
         Application.DoEvents()
     End Sub
 
-    Private Sub BarButtonItem3_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdMarcarTodo.ItemClick
+    Private Sub cmdMarcarTodo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdMarcarTodo.ItemClick
         SelectUnselect(True)
     End Sub
 
@@ -425,8 +423,7 @@ Public Class frmSolvavo
 
             Dim I As Integer
             For I = 0 To docActivo.PaginasImg.Count - 1
-                Dim pg = docActivo.PaginasImg(I)
-                pg.Seleccionado = Seleccionar
+                docActivo.PaginasImg(I).Seleccionado = Seleccionar
             Next
             WinExplorerView1.RefreshData()
 
@@ -435,7 +432,7 @@ Public Class frmSolvavo
         End Try
     End Sub
 
-    Private Sub BarButtonItem4_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdDesmarcarTodo.ItemClick
+    Private Sub cmdDesmarcarTodo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdDesmarcarTodo.ItemClick
         SelectUnselect(False)
     End Sub
 
