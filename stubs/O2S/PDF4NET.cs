@@ -277,13 +277,3 @@ namespace O2S.Components.PDF4NET.Security
     }
 }
 
-// PDF.cs imports these namespaces but uses nothing from them; a namespace needs a type to exist.
-namespace O2S.Components.PDF4NET.Graphics.Fonts
-{
-    internal static class NamespaceMarker { }
-}
-
-namespace O2S.Components.PDF4NET.Graphics.Shapes
-{
-    internal static class NamespaceMarker { }
-}

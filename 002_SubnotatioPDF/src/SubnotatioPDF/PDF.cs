@@ -13,8 +13,6 @@ using System.Text;
 using O2S.Components.PDF4NET;
 using O2S.Components.PDF4NET.Forms;
 using O2S.Components.PDF4NET.Graphics;
-using O2S.Components.PDF4NET.Graphics.Fonts;
-using O2S.Components.PDF4NET.Graphics.Shapes;
 using O2S.Components.PDF4NET.Security;
 using O2S.Components.PDFRender4NET;
 using SubnotatioModel;
@@ -50,11 +48,11 @@ namespace SubnotatioPDF
         /// string points to the PDF store, which is reached through ADO.NET rather than the Entity
         /// Framework context.
         /// </summary>
-        public PDF(string SerialOS2Pdf4Net, string SerialOS2Pdf4Win, string ConnectionsStringPDF)
+        public PDF(string SerialO2SPdf4Net, string SerialO2SPdf4Win, string ConnectionStringPDF)
         {
-            PDFSerial4NET = SerialOS2Pdf4Net;
-            PDFSerial4WIN = SerialOS2Pdf4Win;
-            PDFConnectionString = ConnectionsStringPDF;
+            PDFSerial4NET = SerialO2SPdf4Net;
+            PDFSerial4WIN = SerialO2SPdf4Win;
+            PDFConnectionString = ConnectionStringPDF;
         }
 
         /// <summary>
@@ -155,7 +153,7 @@ namespace SubnotatioPDF
                 file.SerialNumber = PDFSerial4WIN;
                 for (int i = 0; i <= file.PageCount - 1; i++)
                 {
-                    lstImages.Add(((Image)(file.GetPageImage(i, 96))));
+                    lstImages.Add(file.GetPageImage(i, 96));
 
                 }
                 file.Dispose();
@@ -242,10 +240,10 @@ namespace SubnotatioPDF
 
                             Double x, y, width, height;
 
-                            x = (Double)fp.X / PDF.ratioX;
-                            y = (Double)fp.Y / PDF.ratioY;
-                            width = (Double)fp.Width / PDF.ratioX;
-                            height = (Double)fp.Height / PDF.ratioY;
+                            x = fp.X / PDF.ratioX;
+                            y = fp.Y / PDF.ratioY;
+                            width = fp.Width / PDF.ratioX;
+                            height = fp.Height / PDF.ratioY;
 
                             // Every signature box's OrdenFirma must match one signer of the
                             // document. Otherwise DocFirm is null and the MetodoFirma check below
@@ -265,9 +263,9 @@ namespace SubnotatioPDF
                                 if (fp.Orientacion == 1)
                                 {
                                     // 90
-                                    y = (Double)(fp.Y + fp.Height) / PDF.ratioY;
-                                    width = (Double)fp.Height / PDF.ratioY;
-                                    height = (Double)fp.Width / PDF.ratioX;
+                                    y = (fp.Y + fp.Height) / PDF.ratioY;
+                                    width = fp.Height / PDF.ratioY;
+                                    height = fp.Width / PDF.ratioX;
                                 }
 
                                 // For a 270° box the image is anchored at the box's right edge
@@ -275,9 +273,9 @@ namespace SubnotatioPDF
                                 if (fp.Orientacion == 2)
                                 {
                                     //270
-                                    x =(Double)(fp.X + fp.Width) / PDF.ratioX;
-                                    width = (Double)fp.Height / PDF.ratioY;
-                                    height = (Double)fp.Width / PDF.ratioX;
+                                    x =(fp.X + fp.Width) / PDF.ratioX;
+                                    width = fp.Height / PDF.ratioY;
+                                    height = fp.Width / PDF.ratioX;
                                 }
                             }
                             // The layer name depends only on FirmaId, so FirmaId 42 gives
@@ -357,7 +355,7 @@ namespace SubnotatioPDF
 
                 foreach (Pagina pag in doc.Pagina.OrderBy(o => o.NumeroPagina))
                 {
-                    var PageIndex = (int)((Int32)pag.NumeroPagina) - 1;
+                    var PageIndex = (int)pag.NumeroPagina - 1;
                     foreach (FirmaPagina fp in pag.FirmaPagina)
                     {
                         if (fp.Tipo == 0)
@@ -368,10 +366,10 @@ namespace SubnotatioPDF
                             {
                                 Double x, y, width, height;
 
-                                x = (Double)fp.X / PDF.ratioX;
-                                y = (Double)fp.Y / PDF.ratioY;
-                                width = (Double)fp.Width / PDF.ratioX;
-                                height = (Double)fp.Height / PDF.ratioY;
+                                x = fp.X / PDF.ratioX;
+                                y = fp.Y / PDF.ratioY;
+                                width = fp.Width / PDF.ratioX;
+                                height = fp.Height / PDF.ratioY;
 
                                 DocumentoFirmantes DocFirm = fp.Pagina.Documento.DocumentoFirmantes.Where(o => o.OrdenFirma == fp.OrdenFirma).FirstOrDefault();
                                 if (DocFirm.MetodoFirma != "W" && DocFirm.MetodoFirma != "E")
@@ -379,17 +377,17 @@ namespace SubnotatioPDF
                                     if (fp.Orientacion == 1)
                                     {
                                         // 90
-                                        y = (Double)(fp.Y + fp.Height) / PDF.ratioY;
-                                        width = (Double)fp.Height / PDF.ratioY;
-                                        height = (Double)fp.Width / PDF.ratioX;
+                                        y = (fp.Y + fp.Height) / PDF.ratioY;
+                                        width = fp.Height / PDF.ratioY;
+                                        height = fp.Width / PDF.ratioX;
                                     }
 
                                     if (fp.Orientacion == 2)
                                     {
                                         //270
-                                        x =(Double)(fp.X + fp.Width) / PDF.ratioX;
-                                        width = (Double)fp.Height / PDF.ratioY;
-                                        height = (Double)fp.Width / PDF.ratioX;
+                                        x =(fp.X + fp.Width) / PDF.ratioX;
+                                        width = fp.Height / PDF.ratioY;
+                                        height = fp.Width / PDF.ratioX;
                                     }
                                 }
 
@@ -433,10 +431,10 @@ namespace SubnotatioPDF
                             {//SELLO
                                 Double x, y, width, height;
 
-                                x = (Double)fp.X / PDF.ratioX;
-                                y = (Double)fp.Y / PDF.ratioY;
-                                width = (Double)fp.Width / PDF.ratioX;
-                                height = (Double)fp.Height / PDF.ratioY;
+                                x = fp.X / PDF.ratioX;
+                                y = fp.Y / PDF.ratioY;
+                                width = fp.Width / PDF.ratioX;
+                                height = fp.Height / PDF.ratioY;
 
 
                                 using (MemoryStream ms1 = new MemoryStream(doc.Empresas.Sello))
@@ -823,7 +821,6 @@ namespace SubnotatioPDF
                     command.Parameters.AddWithValue("@name", name);
                     SqlDataReader rdr = command.ExecuteReader();
                     rdr.Read();
-                    var pathName = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
                     byte[] file = (byte[])rdr[0];
                     rdr.Close();
                     var ms = new MemoryStream(file);
@@ -855,8 +852,6 @@ namespace SubnotatioPDF
                     command.Parameters.AddWithValue("@name", pathName);
                     SqlDataReader rdr = command.ExecuteReader();
                     rdr.Read();
-                    var name = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
-
                     byte[] file = (byte[])rdr[0];
                     rdr.Close();
                     con.Close();
