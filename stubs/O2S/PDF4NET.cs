@@ -276,4 +276,3 @@ namespace O2S.Components.PDF4NET.Security
         }
     }
 }
-
